@@ -3,6 +3,8 @@ using System.Runtime.InteropServices;
 
 using System.Windows.Forms;
 
+[module: DefaultCharSet(CharSet.Unicode)]
+
 namespace Cydevik.SELVEMEX.Printer
 {
     /// <summary>
