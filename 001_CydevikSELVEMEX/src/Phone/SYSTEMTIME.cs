@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.InteropServices;
 
 namespace Cydevik.SELVEMEX.Phone
 {
@@ -6,6 +7,7 @@ namespace Cydevik.SELVEMEX.Phone
     /// Fields follow the Win32 SYSTEMTIME order with 16-bit members. All start at zero, which is
     /// not a valid month or day, so they must be set before use.
     /// </summary>
+    [StructLayout(LayoutKind.Sequential)]
     public class SYSTEMTIME
     {
         public Int16 wYear;
