@@ -86,11 +86,15 @@ namespace Cydevik.SELVEMEX.RFReader
         /// the callers pass on to Attrib and Halt_B, so changing them changes what the native side
         /// receives.
         /// </summary>
+        [StructLayout(LayoutKind.Sequential)]
         public class BBRFReader_ATQBResponse
         {
             public Byte Constant;
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 4)]
             public Byte[] PICC = new byte[4];
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 4)]
             public Byte[] AppData = new byte[4];
+            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 3)]
             public Byte[] Pro_Info = new byte[3];
 
             public BBRFReader_ATQBResponse()
@@ -102,6 +106,7 @@ namespace Cydevik.SELVEMEX.RFReader
 
         }
 
+        [StructLayout(LayoutKind.Sequential)]
         public class BBRFReader_BitRate
         {
             public BitRate ReaderToCard;
@@ -117,6 +122,7 @@ namespace Cydevik.SELVEMEX.RFReader
         }
 
         //  MIFARE 관련
+        [StructLayout(LayoutKind.Sequential)]
         public class BBRFReader_SW
         {
             public Byte SW1, SW2;
@@ -130,6 +136,7 @@ namespace Cydevik.SELVEMEX.RFReader
         /// Parameter block passed by reference to every MIFARE and purse call. It carries the card
         /// type, the authentication state byte and the block address.
         /// </summary>
+        [StructLayout(LayoutKind.Sequential)]
         public class BBRFReader_Mifare
         {
             public BBRFReader_SCT SmartCard_Type;
@@ -242,66 +249,66 @@ namespace Cydevik.SELVEMEX.RFReader
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Authenticate")]
         private static extern int _BBRFReaderMifare_Authenticate(uint m_hRFReader,
-                                            ref BBRFReader_Mifare Mifare_Authenticate,
-                                            ref BBRFReader_SW Status_SW);
+                                            BBRFReader_Mifare Mifare_Authenticate,
+                                            BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Read")]
         private static extern int _BBRFReaderMifare_Read(uint m_hRFReader,
-                                 ref BBRFReader_Mifare Mifare_Authenticate,
+                                 BBRFReader_Mifare Mifare_Authenticate,
                                  byte[] ResponseData,
-                                 ref BBRFReader_SW Status_SW);
+                                 BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Write")]
         private static extern int _BBRFReaderMifare_Write(uint m_hRFReader,
-                                  ref BBRFReader_Mifare Mifare_Authenticate,
+                                  BBRFReader_Mifare Mifare_Authenticate,
                                   byte[] ResponseData,
-                                  ref BBRFReader_SW Status_SW);
+                                  BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Subtract_Value")]
         private static extern int _BBRFReaderMifare_Subtract_Value(uint m_hRFReader,
-                                           ref BBRFReader_Mifare Mifare_Authenticate,
+                                           BBRFReader_Mifare Mifare_Authenticate,
                                            byte[] MemVal,
-                                           ref BBRFReader_SW Status_SW);
+                                           BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Add_Value")]
         private static extern int _BBRFReaderMifare_Add_Value(uint m_hRFReader,
-                                      ref BBRFReader_Mifare Mifare_Authenticate,
+                                      BBRFReader_Mifare Mifare_Authenticate,
                                       byte[] MemVal,
-                                      ref BBRFReader_SW Status_SW);
+                                      BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Restore")]
         private static extern int _BBRFReaderMifare_Restore(uint m_hRFReader,
-                                    ref BBRFReader_Mifare Mifare_Authenticate,
-                                    ref BBRFReader_SW Status_SW);
+                                    BBRFReader_Mifare Mifare_Authenticate,
+                                    BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Transfer")]
         private static extern int _BBRFReaderMifare_Transfer(uint m_hRFReader,
-                                     ref BBRFReader_Mifare Mifare_Authenticate,
-                                     ref BBRFReader_SW Status_SW);
+                                     BBRFReader_Mifare Mifare_Authenticate,
+                                     BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifare_Create")]
         private static extern int _BBRFReaderMifare_Create(uint m_hRFReader,
-                                   ref BBRFReader_Mifare Mifare_Authenticate,
+                                   BBRFReader_Mifare Mifare_Authenticate,
                                    byte[] PurseVal,
-                                   ref BBRFReader_SW Status_SW);
+                                   BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifarePurse_Read")]
         private static extern int _BBRFReaderMifarePurse_Read(uint m_hRFReader,
-                                      ref BBRFReader_Mifare Mifare_Authenticate,
+                                      BBRFReader_Mifare Mifare_Authenticate,
                                       byte[] PurseVal,
-                                      ref BBRFReader_SW Status_SW);
+                                      BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifarePurse_Debit")]
         private static extern int _BBRFReaderMifarePurse_Debit(uint m_hRFReader,
-                                       ref BBRFReader_Mifare Mifare_Authenticate,
+                                       BBRFReader_Mifare Mifare_Authenticate,
                                        byte[] PurseVal,
-                                       ref BBRFReader_SW Status_SW);
+                                       BBRFReader_SW Status_SW);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderMifarePurse_Credit")]
         private static extern int _BBRFReaderMifarePurse_Credit(uint m_hRFReader,
-                                        ref BBRFReader_Mifare Mifare_Authenticate,
+                                        BBRFReader_Mifare Mifare_Authenticate,
                                         byte[] PurseVal,
-                                        ref BBRFReader_SW Status_SW);
+                                        BBRFReader_SW Status_SW);
         #endregion
 
 
@@ -396,12 +403,7 @@ namespace Cydevik.SELVEMEX.RFReader
                 return false;
             }
             else
-            {
-                // Shows a message box even on success, so every successful RF_On blocks until the
-                // user dismisses it.
-                MessageBox.Show("@.@");
                 return true;
-            }
         }
 
         public bool RF_Off()
@@ -686,7 +688,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Authenticate(m_hRFReader, ref Mifare_Authenticate, ref Status_SW);
+            rtn = _BBRFReaderMifare_Authenticate(m_hRFReader, Mifare_Authenticate, Status_SW);
 
             if (rtn != 0)
             {
@@ -704,7 +706,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Read(m_hRFReader, ref Mifare_Authenticate, ResponseData, ref Status_SW);
+            rtn = _BBRFReaderMifare_Read(m_hRFReader, Mifare_Authenticate, ResponseData, Status_SW);
 
             if (rtn != 0)
             {
@@ -719,7 +721,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Write(m_hRFReader, ref Mifare_Authenticate, ResponseData, ref Status_SW);
+            rtn = _BBRFReaderMifare_Write(m_hRFReader, Mifare_Authenticate, ResponseData, Status_SW);
 
             if (rtn != 0)
             {
@@ -734,7 +736,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Subtract_Value(m_hRFReader, ref Mifare_Authenticate, MemVal,ref Status_SW);
+            rtn = _BBRFReaderMifare_Subtract_Value(m_hRFReader, Mifare_Authenticate, MemVal,Status_SW);
 
             if (rtn != 0)
             {
@@ -749,7 +751,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Add_Value(m_hRFReader, ref Mifare_Authenticate, MemVal,ref Status_SW);
+            rtn = _BBRFReaderMifare_Add_Value(m_hRFReader, Mifare_Authenticate, MemVal,Status_SW);
 
             if (rtn != 0)
             {
@@ -764,7 +766,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Restore(m_hRFReader, ref Mifare_Authenticate ,ref Status_SW);
+            rtn = _BBRFReaderMifare_Restore(m_hRFReader, Mifare_Authenticate ,Status_SW);
 
             if (rtn != 0)
             {
@@ -779,7 +781,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Transfer(m_hRFReader, ref Mifare_Authenticate, ref Status_SW);
+            rtn = _BBRFReaderMifare_Transfer(m_hRFReader, Mifare_Authenticate, Status_SW);
 
             if (rtn != 0)
             {
@@ -794,7 +796,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifare_Create(m_hRFReader, ref Mifare_Authenticate, PurseVal, ref Status_SW);
+            rtn = _BBRFReaderMifare_Create(m_hRFReader, Mifare_Authenticate, PurseVal, Status_SW);
 
             if (rtn != 0)
             {
@@ -812,7 +814,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifarePurse_Read(m_hRFReader, ref Mifare_Authenticate, PurseVal, ref Status_SW);
+            rtn = _BBRFReaderMifarePurse_Read(m_hRFReader, Mifare_Authenticate, PurseVal, Status_SW);
 
             if (rtn != 0)
             {
@@ -827,7 +829,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifarePurse_Debit(m_hRFReader, ref Mifare_Authenticate, PurseVal, ref Status_SW);
+            rtn = _BBRFReaderMifarePurse_Debit(m_hRFReader, Mifare_Authenticate, PurseVal, Status_SW);
 
             if (rtn != 0)
             {
@@ -842,7 +844,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderMifarePurse_Credit(m_hRFReader, ref Mifare_Authenticate, PurseVal, ref Status_SW);
+            rtn = _BBRFReaderMifarePurse_Credit(m_hRFReader, Mifare_Authenticate, PurseVal, Status_SW);
 
             if (rtn != 0)
             {
