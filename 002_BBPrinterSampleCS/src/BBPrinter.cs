@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
-using Cydevik.Printer;  //to use Printer Class
+using Cydevik.SELVEMEX.Printer;  //to use Printer Class
 
 namespace BBPrinterSampleCS
 {

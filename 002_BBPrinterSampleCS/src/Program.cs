@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-using Cydevik.Printer;
+using Cydevik.SELVEMEX.Printer;
 
 
 namespace BBPrinterSampleCS

@@ -280,8 +280,8 @@ namespace Cydevik.SELVEMEX.Printer
         [DllImport("bbappapi.dll", EntryPoint = "BBPrinterGetLineSpacing")]
         private static extern uint _BBPrinterGetLineSpacing( uint printerHandle, ref uint printerLineSpacing );
         /// <summary>
-        /// Init has no wrapper of its own; it is called right after SetDensity and SetLineSpacing,
-        /// and those methods report failure if it does not return ERROR_NONE.
+        /// Wrapped by Init; it is also called right after SetDensity and SetLineSpacing, and those
+        /// methods report failure if it does not return ERROR_NONE.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBPrinterInit")]
         private static extern int _BBPrinterInit( uint printerHandle );
@@ -301,6 +301,18 @@ namespace Cydevik.SELVEMEX.Printer
         private static extern uint _BBPrinterRegisterFontType( uint printerHandle, uint fontSubCode );
         [DllImport("bbappapi.dll", EntryPoint = "BBPrinterRegisterFontFromSet")]
         private static extern uint _BBPrinterRegisterFontFromSet( uint printerHandle, uint codeOfSet, uint fontSubCode );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterCreateDC")]
+        private static extern int _BBPrinterCreateDC( uint printerHandle, uint width, uint height );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterSetFont")]
+        private static extern int _BBPrinterSetFont( uint printerHandle, ref FONTINFO fontInfo );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterBitBlt")]
+        private static extern int _BBPrinterBitBlt( uint printerHandle, string bmpFile, int x, int y, int width, int height, int srcX, int srcY, uint rop );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterDrawText")]
+        private static extern int _BBPrinterDrawText( uint printerHandle, string text, int count, int left, int top, int right, int bottom, uint format );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterPrintDC")]
+        private static extern int _BBPrinterPrintDC( uint printerHandle );
+        [DllImport("bbappapi.dll", EntryPoint = "BBPrinterDeleteDC")]
+        private static extern int _BBPrinterDeleteDC( uint printerHandle );
 
         /// <summary>
         /// Construct a new instance of printer to use Cydevik Printer Library.
@@ -669,6 +681,122 @@ namespace Cydevik.SELVEMEX.Printer
 			// The signed-to-unsigned cast keeps the bit pattern, so a negative result would appear
 			// as a large uint.
 			return (uint)nErrCode;			
+        }
+
+        /// <summary>
+        /// to initialize the printer so that the settings made before take effect
+        /// </summary>
+        /// <returns>
+        /// true : printer is initialized
+        /// false : fail to initialize printer
+        /// </returns>
+        public bool Init()
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterInit( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to create the printer's memory DC, a canvas to draw bitmaps and text on before PrintDC
+        /// </summary>
+        /// <param name="width">canvas width in dots</param>
+        /// <param name="height">canvas height in dots</param>
+        /// <returns>
+        /// true : the DC is created
+        /// false : fail to create the DC
+        /// </returns>
+        public bool CreateDC( uint width, uint height )
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterCreateDC( m_nPrinterHandle, width, height ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to set the font that DrawText uses on the memory DC
+        /// </summary>
+        /// <param name="fontInfo">the desired font</param>
+        /// <returns>
+        /// true : the font is set
+        /// false : fail to set the font
+        /// </returns>
+        public bool SetFont( ref FONTINFO fontInfo )
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterSetFont( m_nPrinterHandle, ref fontInfo ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to copy a bitmap file onto the memory DC
+        /// </summary>
+        /// <param name="bmpFile">bitmap file name</param>
+        /// <param name="x">left of the destination on the DC</param>
+        /// <param name="y">top of the destination on the DC</param>
+        /// <param name="width">width to copy</param>
+        /// <param name="height">height to copy</param>
+        /// <param name="srcX">left of the source in the bitmap</param>
+        /// <param name="srcY">top of the source in the bitmap</param>
+        /// <param name="rop">raster operation, such as 0xCC0020 (SRCCOPY)</param>
+        /// <returns>
+        /// true : the bitmap is drawn
+        /// false : fail to draw the bitmap
+        /// </returns>
+        public bool BitBlt( string bmpFile, int x, int y, int width, int height, int srcX, int srcY, uint rop )
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterBitBlt( m_nPrinterHandle, bmpFile, x, y, width, height, srcX, srcY, rop ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to draw text with the font set by SetFont into a box of the memory DC
+        /// </summary>
+        /// <param name="text">the text to draw</param>
+        /// <param name="count">number of characters to draw, -1 for the whole text</param>
+        /// <param name="left">left of the box</param>
+        /// <param name="top">top of the box</param>
+        /// <param name="right">right of the box</param>
+        /// <param name="bottom">bottom of the box</param>
+        /// <param name="format">text format flags</param>
+        /// <returns>
+        /// true : the text is drawn
+        /// false : fail to draw the text
+        /// </returns>
+        public bool DrawText( string text, int count, int left, int top, int right, int bottom, uint format )
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterDrawText( m_nPrinterHandle, text, count, left, top, right, bottom, format ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to print the memory DC
+        /// </summary>
+        /// <returns>
+        /// true : the DC is printed
+        /// false : fail to print the DC
+        /// </returns>
+        public bool PrintDC()
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterPrintDC( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
+			return true;
+        }
+
+        /// <summary>
+        /// to delete the memory DC
+        /// </summary>
+        /// <returns>
+        /// true : the DC is deleted
+        /// false : fail to delete the DC
+        /// </returns>
+        public bool DeleteDC()
+		{
+			if( IsOpened() == false ) { return false; }
+			if( _BBPrinterDeleteDC( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
+			return true;
         }
 
         /// <summary>
