@@ -39,37 +39,26 @@ static uint32_t move(uint32_t h, int *state, int from, int to)
     return SUCCESS;
 }
 
-uint32_t BBCameraPreviewStartCS(uint32_t h, uint32_t x, uint32_t y, uint32_t w, uint32_t hh, uint32_t fl, uint32_t ef,
-                                uint32_t wb, uint32_t br, uint32_t sa, uint32_t co, uint32_t zo)
-{
-    (void)x; (void)y; (void)w; (void)hh;
-    return start(h, &preview, &zoom, fl, ef, wb, br, sa, co, zo);
-}
-uint32_t BBCameraPreviewStopCS(uint32_t h) { return move(h, &preview, -1, STOPPED); }
-uint32_t BBCameraPreviewPauseCS(uint32_t h) { return move(h, &preview, RUNNING, PAUSED); }
-uint32_t BBCameraPreviewResumeCS(uint32_t h) { return move(h, &preview, PAUSED, RUNNING); }
-uint32_t BBCameraPreviewZoomCS(uint32_t h, uint32_t value)
-{
-    uint32_t r = move(h, &preview, -1, preview);
-    if (r == SUCCESS) zoom = value;
-    return r;
+/* a preview, shown or handing over raw data: start, stop, pause, resume and zoom */
+#define PREVIEW(name, state, zoom_of) \
+uint32_t name##StartCS(uint32_t h, uint32_t x, uint32_t y, uint32_t w, uint32_t hh, uint32_t fl, uint32_t ef, \
+                       uint32_t wb, uint32_t br, uint32_t sa, uint32_t co, uint32_t zo) \
+{ \
+    (void)x; (void)y; (void)w; (void)hh; \
+    return start(h, &state, &zoom_of, fl, ef, wb, br, sa, co, zo); \
+} \
+uint32_t name##StopCS(uint32_t h) { return move(h, &state, -1, STOPPED); } \
+uint32_t name##PauseCS(uint32_t h) { return move(h, &state, RUNNING, PAUSED); } \
+uint32_t name##ResumeCS(uint32_t h) { return move(h, &state, PAUSED, RUNNING); } \
+uint32_t name##ZoomCS(uint32_t h, uint32_t value) \
+{ \
+    uint32_t r = move(h, &state, -1, state); \
+    if (r == SUCCESS) zoom_of = value; \
+    return r; \
 }
 
-uint32_t BBCameraGetRawDataStartCS(uint32_t h, uint32_t x, uint32_t y, uint32_t w, uint32_t hh, uint32_t fl, uint32_t ef,
-                                   uint32_t wb, uint32_t br, uint32_t sa, uint32_t co, uint32_t zo)
-{
-    (void)x; (void)y; (void)w; (void)hh;
-    return start(h, &raw_preview, &raw_zoom, fl, ef, wb, br, sa, co, zo);
-}
-uint32_t BBCameraGetRawDataStopCS(uint32_t h) { return move(h, &raw_preview, -1, STOPPED); }
-uint32_t BBCameraGetRawDataPauseCS(uint32_t h) { return move(h, &raw_preview, RUNNING, PAUSED); }
-uint32_t BBCameraGetRawDataResumeCS(uint32_t h) { return move(h, &raw_preview, PAUSED, RUNNING); }
-uint32_t BBCameraGetRawDataZoomCS(uint32_t h, uint32_t value)
-{
-    uint32_t r = move(h, &raw_preview, -1, raw_preview);
-    if (r == SUCCESS) raw_zoom = value;
-    return r;
-}
+PREVIEW(BBCameraPreview, preview, zoom)
+PREVIEW(BBCameraGetRawData, raw_preview, raw_zoom)
 
 SETTING(BBCameraSetWhiteBalanceCS, white_balance)
 SETTING(BBCameraSetContrastCS, contrast)
