@@ -42,8 +42,7 @@ int32_t BBBarcodeGetDecodeDataNType(int32_t h, wchar16 *buffer, uint8_t *type, i
     fclose(f);
     remove(path);
     *type = (uint8_t)atoi(code);
-    u8_to_u16(data, buffer, size);
-    for (*read = 0; *read < size && buffer[*read]; ++*read) ;
+    *read = (int32_t)u8_to_u16(data, buffer, size);
     return 0;
 }
 

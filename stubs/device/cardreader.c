@@ -46,7 +46,6 @@ uint32_t BBCardReaderReadCardData(uint32_t h, uint32_t track, wchar16 *buffer, i
 {
     CHECK(h);
     if (track < 1 || track > 3 || !tracks[track - 1][0] || *size <= 0) return 1;
-    u8_to_u16(tracks[track - 1], buffer, *size);
-    for (*size = 0; buffer[*size]; ++*size) ;
+    *size = (int32_t)u8_to_u16(tracks[track - 1], buffer, *size);
     return 0;
 }

@@ -39,11 +39,11 @@ void u16_to_u8(const wchar16 *s, char *out, size_t n)
     if (n) out[o] = 0;
 }
 
-void u8_to_u16(const char *s, wchar16 *out, size_t n)
+size_t u8_to_u16(const char *s, wchar16 *out, size_t n)
 {
     const unsigned char *p = (const unsigned char *)s;
     size_t o = 0;
-    if (!out || !n) return;
+    if (!out || !n) return 0;
     while (p && *p) {
         uint32_t c = *p++;
         if (c >= 0xF0) { c = (c & 7) << 18; c |= (*p++ & 63) << 12; c |= (*p++ & 63) << 6; c |= *p++ & 63; }
@@ -59,6 +59,7 @@ void u8_to_u16(const char *s, wchar16 *out, size_t n)
         }
     }
     out[o] = 0;
+    return o;
 }
 
 int dev_append(const char *name, const char *fmt, ...)

@@ -14,11 +14,11 @@ void dev_file(const char *name, char *out, size_t n);
 void dev_path16(const wchar16 *path, char *out, size_t n);
 /* UTF-16 to UTF-8, at most n bytes with the ending 0 */
 void u16_to_u8(const wchar16 *s, char *out, size_t n);
-/* UTF-8 to UTF-16, at most n units with the ending 0 */
-void u8_to_u16(const char *s, wchar16 *out, size_t n);
+/* UTF-8 to UTF-16, at most n units with the ending 0; gives the units written before the 0 */
+size_t u8_to_u16(const char *s, wchar16 *out, size_t n);
 /* append one line to a file of the device folder; 0 where it can't be written */
 int dev_append(const char *name, const char *fmt, ...);
-/* the first line of a file of the device folder, its line end cut; 0 where there is none */
+/* the next line of f, its line end cut; 0 where there is none */
 int dev_readline(FILE *f, char *out, size_t n);
 /* a fresh nonzero handle */
 uint32_t dev_new_handle(void);

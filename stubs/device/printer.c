@@ -58,14 +58,22 @@ int BBPrinterPrintBarcode(uint32_t h, const wchar16 *data, uint32_t height, uint
     return dev_append("printer.txt", "[barcode %u: %s]", system, buf) ? ERROR_NONE : ERROR_NOT_OPENED;
 }
 
+/* a bitmap file's name as given, where the file is there to print; 0 where it is missing */
+static int bitmap(const wchar16 *file, char *name, size_t n)
+{
+    char path[1024];
+    dev_path16(file, path, sizeof path);
+    if (access(path, R_OK) != 0) return 0;
+    u16_to_u8(file, name, n);
+    return 1;
+}
+
 int BBPrinterPrintBitmap(uint32_t h, const wchar16 *file, uint32_t option)
 {
-    char path[1024], name[1024];
+    char name[1024];
     (void)option;
     CHECK(h);
-    dev_path16(file, path, sizeof path);
-    if (access(path, R_OK) != 0) return 2;
-    u16_to_u8(file, name, sizeof name);
+    if (!bitmap(file, name, sizeof name)) return 2;
     return dev_append("printer.txt", "[bitmap %s]", name) ? ERROR_NONE : ERROR_NOT_OPENED;
 }
 
@@ -108,13 +116,11 @@ int BBPrinterSetFont(uint32_t h, const font_info *font)
 int BBPrinterBitBlt(uint32_t h, const wchar16 *file, int32_t x, int32_t y, int32_t width, int32_t height,
                     int32_t src_x, int32_t src_y, uint32_t rop)
 {
-    char path[1024], name[1024];
+    char name[1024];
     size_t l = strlen(dc_bitmaps);
     (void)width; (void)height; (void)src_x; (void)src_y; (void)rop;
     CHECK_DC(h);
-    dev_path16(file, path, sizeof path);
-    if (access(path, R_OK) != 0) return 2;
-    u16_to_u8(file, name, sizeof name);
+    if (!bitmap(file, name, sizeof name)) return 2;
     snprintf(dc_bitmaps + l, sizeof dc_bitmaps - l, " %s@%d,%d", name, x, y);
     return ERROR_NONE;
 }
