@@ -10,7 +10,7 @@ namespace BBPrinterSampleCS.Tests
     /// Each job through the sample's own window, under Xvfb, with the device stand-in printing to
     /// printer.txt.
     /// </summary>
-    public class BBPrinterTests : DeviceFolder, IDisposable
+    public class BBPrinterTests : DeviceFolder
     {
         readonly BBPrinter form = new BBPrinter();
 
@@ -27,7 +27,7 @@ namespace BBPrinterSampleCS.Tests
             Assert.Equal("[ Printer Open ]", State);
         }
 
-        public new void Dispose()
+        public override void Dispose()
         {
             Click("btClose");
             form.Dispose();

@@ -21,6 +21,6 @@ namespace LibraryTests
 
         protected string DeviceFile(string name) { return Path.Combine(Device, name); }
 
-        public void Dispose() { Directory.Delete(Device, true); }
+        public virtual void Dispose() { Directory.Delete(Device, true); }
     }
 }
