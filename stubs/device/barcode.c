@@ -24,8 +24,7 @@ int32_t BBBarcodeWaitReading(int32_t h)
     char path[1024];
     FILE *f;
     CHECK(h);
-    dev_file("barcode.txt", path, sizeof path);
-    if (client_handle || !(f = fopen(path, "r"))) return SC_ERR_NOBUFFER;
+    if (client_handle || !(f = dev_open_filled("barcode.txt", path, sizeof path))) return SC_ERR_NOBUFFER;
     fclose(f);
     return 0;
 }
@@ -35,8 +34,7 @@ int32_t BBBarcodeGetDecodeDataNType(int32_t h, wchar16 *buffer, uint8_t *type, i
     char path[1024], data[1024], code[16] = "0";
     FILE *f;
     CHECK(h);
-    dev_file("barcode.txt", path, sizeof path);
-    if (!(f = fopen(path, "r"))) return SC_ERR_NOBUFFER;
+    if (!(f = dev_open_filled("barcode.txt", path, sizeof path))) return SC_ERR_NOBUFFER;
     if (!dev_readline(f, data, sizeof data)) data[0] = 0;
     dev_readline(f, code, sizeof code);
     fclose(f);

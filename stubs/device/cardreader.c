@@ -12,7 +12,8 @@ uint32_t BBCardReaderOpen(uint32_t reserved) { (void)reserved; return reader = d
 int32_t BBCardReaderClose(uint32_t h) { CHECK(h); reader = 0; return 0; }
 uint32_t BBCardReaderStopAsyncReadData(uint32_t h) { CHECK(h); return 0; }
 
-/* reports a swipe: takes card.txt away and hands over all its tracks, one a line */
+/* reports a swipe: takes card.txt away, once it holds something, and hands over all its
+   tracks, one a line */
 uint32_t BBCardReaderReadString(uint32_t h, uint32_t track, wchar16 *data)
 {
     char path[1024], all[sizeof tracks + 3] = "";
@@ -20,8 +21,7 @@ uint32_t BBCardReaderReadString(uint32_t h, uint32_t track, wchar16 *data)
     int i;
     (void)track;
     CHECK(h);
-    dev_file("card.txt", path, sizeof path);
-    if (!(f = fopen(path, "r"))) return 1;
+    if (!(f = dev_open_filled("card.txt", path, sizeof path))) return 1;
     for (i = 0; i < 3; i++)
         if (!dev_readline(f, tracks[i], sizeof tracks[i])) tracks[i][0] = 0;
     fclose(f);

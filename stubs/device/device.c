@@ -77,6 +77,16 @@ int dev_append(const char *name, const char *fmt, ...)
     return 1;
 }
 
+FILE *dev_open_filled(const char *name, char *out, size_t n)
+{
+    FILE *f;
+    dev_file(name, out, n);
+    if (!(f = fopen(out, "r"))) return 0;
+    if (fgetc(f) == EOF) { fclose(f); return 0; }
+    rewind(f);
+    return f;
+}
+
 int dev_readline(FILE *f, char *out, size_t n)
 {
     size_t l;

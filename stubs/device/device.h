@@ -18,6 +18,9 @@ void u16_to_u8(const wchar16 *s, char *out, size_t n);
 size_t u8_to_u16(const char *s, wchar16 *out, size_t n);
 /* append one line to a file of the device folder; 0 where it can't be written */
 int dev_append(const char *name, const char *fmt, ...);
+/* a file of the device folder opened for reading, its path in out; 0 where it is missing or
+   still empty (its writer has not finished) */
+FILE *dev_open_filled(const char *name, char *out, size_t n);
 /* the next line of f, its line end cut; 0 where there is none */
 int dev_readline(FILE *f, char *out, size_t n);
 /* a fresh nonzero handle */
