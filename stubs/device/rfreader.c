@@ -103,35 +103,35 @@ int BBRFReaderISO14443_A_ProtocolParameterSelection(uint32_t h, uint32_t cid, ui
 }
 
 /* ISO 14443 B: the card answers with its serial number as its PUPI */
-static int answer_b(uint32_t h, atqb_response **atqb)
+static int answer_b(uint32_t h, atqb_response *atqb)
 {
     static const uint8_t pro_info[3] = { 0x00, 0x71, 0x85 };
     CHECK(h);
     if (!rf_on) return CARD_MISSING;
-    (*atqb)->constant = 0x50;
-    memcpy((*atqb)->picc, serial, 4);
-    memset((*atqb)->app_data, 0, 4);
-    memcpy((*atqb)->pro_info, pro_info, 3);
+    atqb->constant = 0x50;
+    memcpy(atqb->picc, serial, 4);
+    memset(atqb->app_data, 0, 4);
+    memcpy(atqb->pro_info, pro_info, 3);
     return SUCCESS;
 }
-int BBRFReaderISO14443_B_Request_B(uint32_t h, uint32_t afi, uint32_t slots, atqb_response **atqb) { (void)afi; (void)slots; return answer_b(h, atqb); }
-int BBRFReaderISO14443_B_RequestALL_B(uint32_t h, uint32_t afi, uint32_t slots, atqb_response **atqb) { (void)afi; (void)slots; return answer_b(h, atqb); }
-int BBRFReaderISO14443_B_SlotMarker(uint32_t h, uint32_t slot, atqb_response **atqb) { (void)slot; return answer_b(h, atqb); }
+int BBRFReaderISO14443_B_Request_B(uint32_t h, uint32_t afi, uint32_t slots, atqb_response *atqb) { (void)afi; (void)slots; return answer_b(h, atqb); }
+int BBRFReaderISO14443_B_RequestALL_B(uint32_t h, uint32_t afi, uint32_t slots, atqb_response *atqb) { (void)afi; (void)slots; return answer_b(h, atqb); }
+int BBRFReaderISO14443_B_SlotMarker(uint32_t h, uint32_t slot, atqb_response *atqb) { (void)slot; return answer_b(h, atqb); }
 
-int BBRFReaderISO14443_B_Attrib(uint32_t h, uint8_t **picc, uint8_t **pro_info, uint32_t cid, const bit_rate *rate, uint32_t *response)
+int BBRFReaderISO14443_B_Attrib(uint32_t h, const uint8_t *picc, const uint8_t *pro_info, uint32_t cid, const bit_rate *rate, uint32_t *response)
 {
     (void)pro_info;
     CHECK(h);
-    if (!rf_on || memcmp(*picc, serial, 4)) return CARD_MISSING;
+    if (!rf_on || memcmp(picc, serial, 4)) return CARD_MISSING;
     bit_rate_b = rate->reader_to_card | rate->card_to_reader;
     *response = cid;
     return SUCCESS;
 }
 
-int BBRFReaderISO14443_B_Halt_B(uint32_t h, uint8_t **picc)
+int BBRFReaderISO14443_B_Halt_B(uint32_t h, const uint8_t *picc)
 {
     CHECK(h);
-    return rf_on && !memcmp(*picc, serial, 4) ? SUCCESS : CARD_MISSING;
+    return rf_on && !memcmp(picc, serial, 4) ? SUCCESS : CARD_MISSING;
 }
 
 /* Mifare: every block command needs the block's sector authenticated */

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Text;
 using Xunit;
 using Cydevik.SELVEMEX.Phone;
 
@@ -7,9 +8,6 @@ namespace LibraryTests
 {
     public class PhoneTests : DeviceFolder
     {
-        /// <summary>The answer a getter wrote into a string given as its buffer.</summary>
-        static string Answer(string buffer) { return buffer.Substring(0, buffer.IndexOf('\0')); }
-
         static Phone OpenPhone()
         {
             Phone phone = new Phone();
@@ -36,13 +34,13 @@ namespace LibraryTests
             Assert.True(phone.SendSMS("05551112233", "05320000000", "Selam", 0));
             Assert.Equal("05551112233\tSelam\n", File.ReadAllText(DeviceFile("sms-out.txt")));
             SYSTEMTIME time = new SYSTEMTIME();
-            string callback = new string('\0', 32), message = new string('\0', 160), sender = new string('\0', 32);
+            StringBuilder callback = new StringBuilder(32), message = new StringBuilder(160), sender = new StringBuilder(32);
             Assert.True(phone.ReadNewSMS(time, callback, 32, message, 160));
-            Assert.Equal("05321234567", Answer(callback));
-            Assert.Equal("Merhaba dünya", Answer(message));
+            Assert.Equal("05321234567", callback.ToString());
+            Assert.Equal("Merhaba dünya", message.ToString());
             Assert.Equal(File.GetLastWriteTime(DeviceFile("sms-in.txt")).Year, time.wYear);
             Assert.True(phone.GetSender(sender, 32));
-            Assert.Equal("05321234567", Answer(sender));
+            Assert.Equal("05321234567", sender.ToString());
             Assert.True(phone.GetRcvMsgCount(ref count, ref unread));
             Assert.Equal(2u, count);
             Assert.Equal(1u, unread);
@@ -55,6 +53,12 @@ namespace LibraryTests
             char[] number = new char[32];
             Assert.True(phone.GetPhoneNumber(number, 32));
             Assert.Equal("05320001122", new string(number).TrimEnd('\0'));
+            StringBuilder mdn = new StringBuilder(16), msin = new StringBuilder(16), mcc = new StringBuilder(4), mnc = new StringBuilder(4);
+            Assert.True(phone.GetMDN(mdn, 16, 1));
+            Assert.Equal("05320001122", mdn.ToString());
+            Assert.True(phone.SetIMSI("05320001122", "1234567890", "286", "01"));
+            Assert.True(phone.GetIMSI(mdn, 16, msin, 16, mcc, 4, mnc, 4));
+            Assert.Equal("1234567890 286 01", msin + " " + mcc + " " + mnc);
             Assert.True(phone.Close());
         }
 
@@ -64,7 +68,7 @@ namespace LibraryTests
             File.WriteAllLines(DeviceFile("sms-in.txt"), new[] { "05321234567\tMerhaba" });
             Phone phone = OpenPhone();
             SYSTEMTIME time = new SYSTEMTIME();
-            string callback = new string('\0', 32), message = new string('\0', 160);
+            StringBuilder callback = new StringBuilder(32), message = new StringBuilder(160);
             Assert.True(phone.ReadNewSMS(time, callback, 32, message, 160));
             Assert.False(phone.ReadNewSMS(time, callback, 32, message, 160));
             Assert.True(phone.ReadOldSMS(0, time, callback, 32, message, 160));

@@ -54,6 +54,8 @@ namespace LibraryTests
                 Assert.True(reader.ISO14443_B_Request_B(0, 0, ref atqb));
                 Assert.Equal(serial, atqb.PICC);
                 Assert.True(reader.ISO14443_B_Attrib(ref atqb, 1, new RFReader.BBRFReader_BitRate(), ref attrib));
+                Assert.True(reader.ISO14443_B_Halt_B(ref atqb));
+                Assert.Equal(serial, atqb.PICC);
                 Assert.True(reader.RF_Off());
                 Assert.True(reader.Close());
             });

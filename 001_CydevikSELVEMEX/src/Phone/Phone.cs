@@ -1,6 +1,7 @@
 namespace Cydevik.SELVEMEX.Phone
 {
     using System.Runtime.InteropServices;
+    using System.Text;
 
     public class Phone
     {
@@ -83,17 +84,17 @@ namespace Cydevik.SELVEMEX.Phone
         }
 
         /// <summary>
-        /// The string and SYSTEMTIME arguments are passed straight to the native call. The nSize
+        /// The StringBuilder and SYSTEMTIME arguments are passed straight to the native call. The nSize
         /// values are handed over as the buffer sizes that go with them.
         /// </summary>
-        public bool ReadVoiceSMS(SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg, ref uint pnTI)
+        public bool ReadVoiceSMS(SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg, ref uint pnTI)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneReadVoiceSMS(m_nPhoneHandle, pstCallTime, lpCallbackNum, nSizeNum, lpMsg, nSizeMsg, ref pnTI)) return false;
             else return true;
         }
 
-        public bool GetRfSts(string lpDest, uint nDestSize)
+        public bool GetRfSts(StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetRfSts(m_nPhoneHandle, lpDest, nDestSize)) return false;
@@ -195,14 +196,14 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetCallbackNumber(string lpDest, uint nDestSize)
+        public bool GetCallbackNumber(StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetCallbackNumber(m_nPhoneHandle, lpDest, nDestSize)) return false;
             else return true;
         }
 
-        public bool GetSender(string lpDest, uint nDestSize)
+        public bool GetSender(StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetSender(m_nPhoneHandle, lpDest, nDestSize)) return false;
@@ -251,14 +252,14 @@ namespace Cydevik.SELVEMEX.Phone
         /// <summary>
         /// ReadNewSMS takes no index. ReadOldSMS selects a stored message by nIndex.
         /// </summary>
-        public bool ReadNewSMS(SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg)
+        public bool ReadNewSMS(SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneReadNewSMS(m_nPhoneHandle, pstCallTime, lpCallbackNum, nSizeNum, lpMsg, nSizeMsg)) return false;
             else return true;
         }
 
-        public bool ReadOldSMS(uint nIndex, SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg)
+        public bool ReadOldSMS(uint nIndex, SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneReadOldSMS(m_nPhoneHandle, nIndex, pstCallTime, lpCallbackNum, nSizeNum, lpMsg, nSizeMsg)) return false;
@@ -272,7 +273,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetModemVersion(string lpVersion, uint nDestSize)
+        public bool GetModemVersion(StringBuilder lpVersion, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetModemVersion(m_nPhoneHandle, lpVersion, nDestSize)) return false;
@@ -293,7 +294,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetStateInfo(string lpDest, uint nDestSize)
+        public bool GetStateInfo(StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetStateInfo(m_nPhoneHandle, lpDest, nDestSize)) return false;
@@ -357,7 +358,7 @@ namespace Cydevik.SELVEMEX.Phone
         }
 
         /// <summary>
-        /// This is the only read that passes a char array instead of a string. The array and
+        /// This is the only read that passes a char array instead of a StringBuilder. The array and
         /// nDestSize go to the native call together, so nDestSize should match the array length.
         /// </summary>
         public bool GetPhoneNumber(char[] lpPhoneNumber, uint nDestSize)
@@ -375,10 +376,9 @@ namespace Cydevik.SELVEMEX.Phone
         }
 
         /// <summary>
-        /// lpMNC is declared ref here but handed to the native call by value, the same as the other
-        /// three strings.
+        /// Each of the four parts is written into its StringBuilder, at most the size given with it.
         /// </summary>
-        public bool GetIMSI(string lpMDN, uint nMDNSize, string lpMSIN, uint nMSINSize, string lpMCC, uint nMCCSize, ref string lpMNC, uint nMNCSize)
+        public bool GetIMSI(StringBuilder lpMDN, uint nMDNSize, StringBuilder lpMSIN, uint nMSINSize, StringBuilder lpMCC, uint nMCCSize, StringBuilder lpMNC, uint nMNCSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetIMSI(m_nPhoneHandle, lpMDN, nMDNSize, lpMSIN, nMSINSize, lpMCC, nMCCSize, lpMNC, nMNCSize)) return false;
@@ -397,7 +397,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetMDN(string lpMDN, uint nSizeOfMDN, uint nNam)
+        public bool GetMDN(StringBuilder lpMDN, uint nSizeOfMDN, uint nNam)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetMDN(m_nPhoneHandle, lpMDN, nSizeOfMDN, nNam)) return false;
@@ -411,7 +411,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetMSIN(string lpMSIN, uint nSizeOfMSIN, uint nNam)
+        public bool GetMSIN(StringBuilder lpMSIN, uint nSizeOfMSIN, uint nNam)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetMSIN(m_nPhoneHandle, lpMSIN, nSizeOfMSIN, nNam)) return false;
@@ -425,7 +425,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetMCC(string lpMCC, uint nSizeOfMCC, uint nNam)
+        public bool GetMCC(StringBuilder lpMCC, uint nSizeOfMCC, uint nNam)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetMCC(m_nPhoneHandle, lpMCC, nSizeOfMCC, nNam)) return false;
@@ -439,7 +439,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetMNC(string lpMNC, uint nSizeOfMNC, uint nNam)
+        public bool GetMNC(StringBuilder lpMNC, uint nSizeOfMNC, uint nNam)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetMNC(m_nPhoneHandle, lpMNC, nSizeOfMNC, nNam)) return false;
@@ -464,7 +464,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetNamName(string lpDest, uint nDestSize)
+        public bool GetNamName(StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetNamName(m_nPhoneHandle, lpDest, nDestSize)) return false;
@@ -496,7 +496,7 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetNamInfo(uint nNAM, string lpDest, uint nDestSize)
+        public bool GetNamInfo(uint nNAM, StringBuilder lpDest, uint nDestSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBPhoneGetNamInfo(m_nPhoneHandle, nNAM, lpDest, nDestSize)) return false;
@@ -608,14 +608,14 @@ namespace Cydevik.SELVEMEX.Phone
         /// The four CdmaPrgm natives take no phone handle. Here they are still refused while the
         /// instance is closed.
         /// </summary>
-        public bool GetCdmaPrgmMutex(string lpMutexName, uint nSize)
+        public bool GetCdmaPrgmMutex(StringBuilder lpMutexName, uint nSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBGetCdmaPrgmMutex(lpMutexName, nSize)) return false;
             else return true;
         }
 
-        public bool GetCdmaPrgmPath(string lpMutexName, uint nSize)
+        public bool GetCdmaPrgmPath(StringBuilder lpMutexName, uint nSize)
         {
             if (!IsOpened()) return false;
             else if (!_BBGetCdmaPrgmPath(lpMutexName, nSize)) return false;
@@ -687,10 +687,10 @@ namespace Cydevik.SELVEMEX.Phone
         /// SYSTEMTIME is passed by value in every import that uses it.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneReadVoiceSMS")]
-        private static extern bool _BBPhoneReadVoiceSMS(uint m_nPhoneHandle, SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg, ref uint pnTI);
+        private static extern bool _BBPhoneReadVoiceSMS(uint m_nPhoneHandle, SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg, ref uint pnTI);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetRfSts")]
-        private static extern bool _BBPhoneGetRfSts(uint m_nPhoneHandle, string lpDest, uint nDestSize);
+        private static extern bool _BBPhoneGetRfSts(uint m_nPhoneHandle, StringBuilder lpDest, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetPrev")]
         private static extern bool _BBPhoneGetPrev(uint m_nPhoneHandle, ref uint pnPrev);
@@ -732,10 +732,10 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneSendSMS(uint m_nPhoneHandle, string lpCallNum, string lpCallbackNum, string lpMsg, uint nPriorityLevel);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneReadNewSMS")]
-        private static extern bool _BBPhoneReadNewSMS(uint m_nPhoneHandle, SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg);
+        private static extern bool _BBPhoneReadNewSMS(uint m_nPhoneHandle, SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneReadOldSMS")]
-        private static extern bool _BBPhoneReadOldSMS(uint m_nPhoneHandle, uint nIndex, SYSTEMTIME pstCallTime, string lpCallbackNum, uint nSizeNum, string lpMsg, uint nSizeMsg);
+        private static extern bool _BBPhoneReadOldSMS(uint m_nPhoneHandle, uint nIndex, SYSTEMTIME pstCallTime, StringBuilder lpCallbackNum, uint nSizeNum, StringBuilder lpMsg, uint nSizeMsg);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneCallUp")]
         private static extern bool _BBPhoneCallUp(uint m_nPhoneHandle, string lpCallNum);
@@ -750,16 +750,16 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneIsTraffic(uint m_nPhoneHandle, ref uint pnRSSIGrade, ref bool pbIsTraffic);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetSender")]
-        private static extern bool _BBPhoneGetSender(uint m_nPhoneHandle, string lpDest, uint nDestSize);
+        private static extern bool _BBPhoneGetSender(uint m_nPhoneHandle, StringBuilder lpDest, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetCallbackNumber")]
-        private static extern bool _BBPhoneGetCallbackNumber(uint m_nPhoneHandle, string lpDest, uint nDestSize);
+        private static extern bool _BBPhoneGetCallbackNumber(uint m_nPhoneHandle, StringBuilder lpDest, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetRcvMsgCount")]
         private static extern bool _BBPhoneGetRcvMsgCount(uint m_nPhoneHandle, ref uint RcvCnt, ref uint pnUnreadCnt);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetModemVersion")]
-        private static extern bool _BBPhoneGetModemVersion(uint m_nPhoneHandle, string lpVersion, uint nDestSize);
+        private static extern bool _BBPhoneGetModemVersion(uint m_nPhoneHandle, StringBuilder lpVersion, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetTime")]
         private static extern bool _BBPhoneGetTime(uint m_nPhoneHandle, SYSTEMTIME pstTime);
@@ -768,7 +768,7 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneIsRegistered(uint m_nPhoneHandle, ref uint pnStsReg);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetStateInfo")]
-        private static extern bool _BBPhoneGetStateInfo(uint m_nPhoneHandle, string lpDest, uint nDestSize);
+        private static extern bool _BBPhoneGetStateInfo(uint m_nPhoneHandle, StringBuilder lpDest, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetAutoAnswer")]
         private static extern bool _BBPhoneSetAutoAnswer(uint m_nPhoneHandle, bool bOn);
@@ -796,7 +796,7 @@ namespace Cydevik.SELVEMEX.Phone
 
         /// <summary>
         /// char[] is marshaled as an array. The other text arguments in these imports are marshaled
-        /// as strings.
+        /// as strings, or as buffers for the StringBuilder outputs.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetPhoneNumber")]
         private static extern bool _BBPhoneGetPhoneNumber(uint m_nPhoneHandle, char[] lpPhoneNumber, uint nDestSize);
@@ -805,34 +805,34 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneSetIMSI(uint m_nPhoneHandle, string lpMDN, string lpMSIN, string lpMCC, string lpMNC);
 
         /// <summary>
-        /// All four strings are passed by value, each followed by its size argument.
+        /// All four buffers are passed together, each followed by its size argument.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetIMSI")]
-        private static extern bool _BBPhoneGetIMSI(uint m_nPhoneHandle, string lpMDN, uint nMDNSize, string lpMSIN, uint nMSINSize, string lpMCC, uint nMCCSize, string lpMNC, uint nMNCSize);
+        private static extern bool _BBPhoneGetIMSI(uint m_nPhoneHandle, StringBuilder lpMDN, uint nMDNSize, StringBuilder lpMSIN, uint nMSINSize, StringBuilder lpMCC, uint nMCCSize, StringBuilder lpMNC, uint nMNCSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetMDN")]
         private static extern bool _BBPhoneSetMDN(uint m_nPhoneHandle, string lpMDN, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetMDN")]
-        private static extern bool _BBPhoneGetMDN(uint m_nPhoneHandle, string lpMDN, uint nSizeOfMDN, uint nNam);
+        private static extern bool _BBPhoneGetMDN(uint m_nPhoneHandle, StringBuilder lpMDN, uint nSizeOfMDN, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetMSIN")]
         private static extern bool _BBPhoneSetMSIN(uint m_nPhoneHandle, string lpMSIN, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetMSIN")]
-        private static extern bool _BBPhoneGetMSIN(uint m_nPhoneHandle, string lpMSIN, uint nSizeOfMSIN, uint nNam);
+        private static extern bool _BBPhoneGetMSIN(uint m_nPhoneHandle, StringBuilder lpMSIN, uint nSizeOfMSIN, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetMCC")]
         private static extern bool _BBPhoneSetMCC(uint m_nPhoneHandle, string lpMCC, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetMCC")]
-        private static extern bool _BBPhoneGetMCC(uint m_nPhoneHandle, string lpMCC, uint nSizeOfMCC, uint nNam);
+        private static extern bool _BBPhoneGetMCC(uint m_nPhoneHandle, StringBuilder lpMCC, uint nSizeOfMCC, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetMNC")]
         private static extern bool _BBPhoneSetMNC(uint m_nPhoneHandle, string lpMNC, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetMNC")]
-        private static extern bool _BBPhoneGetMNC(uint m_nPhoneHandle, string lpMNC, uint nSizeOfMNC, uint nNam);
+        private static extern bool _BBPhoneGetMNC(uint m_nPhoneHandle, StringBuilder lpMNC, uint nSizeOfMNC, uint nNam);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneAnotherCall")]
         private static extern bool _BBPhoneAnotherCall(uint m_nPhoneHandle, string lpCallNum);
@@ -841,7 +841,7 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneConferenceCall(uint m_nPhoneHandle, string lpCallNum);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetNamName")]
-        private static extern bool _BBPhoneGetNamName(uint m_nPhoneHandle, string lpDest, uint nDestSize);
+        private static extern bool _BBPhoneGetNamName(uint m_nPhoneHandle, StringBuilder lpDest, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneSetNAM")]
         private static extern bool _BBPhoneSetNAM(uint m_nPhoneHandle, uint nNAM);
@@ -853,7 +853,7 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBPhoneSetNamInfo(uint m_nPhoneHandle, uint nNAM, string lpSrc);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneGetNamInfo")]
-        private static extern bool _BBPhoneGetNamInfo(uint m_nPhoneHandle, uint nNAM, string lpSrc, uint nDestSize);
+        private static extern bool _BBPhoneGetNamInfo(uint m_nPhoneHandle, uint nNAM, StringBuilder lpSrc, uint nDestSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBPhoneModemInitial")]
         private static extern bool _BBPhoneModemInitial(uint m_nPhoneHandle);
@@ -896,10 +896,10 @@ namespace Cydevik.SELVEMEX.Phone
         /// These natives work on process-wide settings and take no handle.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBGetCdmaPrgmMutex")]
-        private static extern bool _BBGetCdmaPrgmMutex(string lpMutexName, uint nSize);
+        private static extern bool _BBGetCdmaPrgmMutex(StringBuilder lpMutexName, uint nSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBGetCdmaPrgmPath")]
-        private static extern bool _BBGetCdmaPrgmPath(string lpMutexName, uint nSize);
+        private static extern bool _BBGetCdmaPrgmPath(StringBuilder lpMutexName, uint nSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBSetCdmaPrgmPath")]
         private static extern bool _BBSetCdmaPrgmPath(string lpPrgmPath);

@@ -219,29 +219,29 @@ namespace Cydevik.SELVEMEX.RFReader
 
         
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderISO14443_B_Request_B")]
-        private static extern int _BBRFReaderISO14443_B_Request_B(uint m_hRFReader, uint AFI, uint NBSlot, ref BBRFReader_ATQBResponse ATQB);
+        private static extern int _BBRFReaderISO14443_B_Request_B(uint m_hRFReader, uint AFI, uint NBSlot, [In, Out] BBRFReader_ATQBResponse ATQB);
 
         
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderISO14443_B_RequestALL_B")]
-        private static extern int _BBRFReaderISO14443_B_RequestALL_B(uint m_hRFReader, uint AFI, uint NBSlot, ref BBRFReader_ATQBResponse ATQB);
+        private static extern int _BBRFReaderISO14443_B_RequestALL_B(uint m_hRFReader, uint AFI, uint NBSlot, [In, Out] BBRFReader_ATQBResponse ATQB);
 
         
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderISO14443_B_SlotMarker")]
-        private static extern int _BBRFReaderISO14443_B_SlotMarker(uint m_hRFReader, uint NBSlot, ref BBRFReader_ATQBResponse ATQB);
+        private static extern int _BBRFReaderISO14443_B_SlotMarker(uint m_hRFReader, uint NBSlot, [In, Out] BBRFReader_ATQBResponse ATQB);
 
         
         /// <summary>
-        /// The ref byte[] parameters marshal a reference to an array, not the bytes inline. Keep
-        /// the wrapper's field arguments in step with this signature.
+        /// The byte[] parameters pass a pointer to the array's bytes. Keep the wrapper's field
+        /// arguments in step with this signature.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderISO14443_B_Attrib")]
         private static extern int _BBRFReaderISO14443_B_Attrib(uint m_hRFReader,
-                                                       ref byte[] ATQB_PICC, ref byte[] ATQB_ProInfo,
+                                                       byte[] ATQB_PICC, byte[] ATQB_ProInfo,
                                                        uint CID, BBRFReader_BitRate Bit, ref uint Attrib_Resp);
 
         
         [DllImport("bbappapi.dll", EntryPoint = "BBRFReaderISO14443_B_Halt_B")]
-        private static extern int _BBRFReaderISO14443_B_Halt_B(uint m_hRFReader, ref byte[] ATQB_PICC);
+        private static extern int _BBRFReaderISO14443_B_Halt_B(uint m_hRFReader, byte[] ATQB_PICC);
 
 
         #region //  ==========> Mifare Command
@@ -597,7 +597,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderISO14443_B_Request_B(m_hRFReader, AFI, NBSlot, ref ATQB);
+            rtn = _BBRFReaderISO14443_B_Request_B(m_hRFReader, AFI, NBSlot, ATQB);
 
             if (rtn != 0)
             {
@@ -612,7 +612,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderISO14443_B_RequestALL_B(m_hRFReader,AFI,  NBSlot, ref ATQB);
+            rtn = _BBRFReaderISO14443_B_RequestALL_B(m_hRFReader,AFI,  NBSlot, ATQB);
 
             if (rtn != 0)
             {
@@ -630,7 +630,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderISO14443_B_SlotMarker(m_hRFReader, NBSlot,  ref ATQB);
+            rtn = _BBRFReaderISO14443_B_SlotMarker(m_hRFReader, NBSlot,  ATQB);
 
             if (rtn != 0)
             {
@@ -650,7 +650,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderISO14443_B_Attrib(m_hRFReader,ref ATQB.PICC,ref ATQB.Pro_Info, CID,  Bit,  
+            rtn = _BBRFReaderISO14443_B_Attrib(m_hRFReader,ATQB.PICC,ATQB.Pro_Info, CID,  Bit,  
                                                                        ref Attrib_Resp);
 
             if (rtn != 0)
@@ -670,7 +670,7 @@ namespace Cydevik.SELVEMEX.RFReader
         {
             int rtn = 0;
             if (IsOpened() == false) return false;
-            rtn = _BBRFReaderISO14443_B_Halt_B(m_hRFReader, ref ATQB.PICC);
+            rtn = _BBRFReaderISO14443_B_Halt_B(m_hRFReader, ATQB.PICC);
 
             if (rtn != 0)
             {
