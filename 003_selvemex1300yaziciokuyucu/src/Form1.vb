@@ -119,6 +119,9 @@ Public Class Form1
 
 
         Catch ex As Exception
+            ' What failed is told, and the card reader closed above is opened again.
+            okuyucuAc()
+            MsgBox(ex.Message)
         End Try
         Timer1.Enabled = True
     End Sub
@@ -211,9 +214,9 @@ Public Class Form1
     Sub bilgioku()
         If Not (m_cardreader Is Nothing) Then
             If txtokuyucu.Text.Trim.ToString.Length = 0 Then Exit Sub
-            ' Convert.ToInt32 throws on a non-numeric track number. An empty one returns before
-            ' this.
-            Dim trackIndex As Integer = Convert.ToInt32(txtokuyucu.Text)
+            ' A track number that is not a whole number of 0 or more is not read, as an empty one.
+            Dim trackIndex As UInteger
+            If Not UInteger.TryParse(txtokuyucu.Text, trackIndex) Then Exit Sub
             Dim buffer As New System.Text.StringBuilder(1024)
             Dim length As Integer = 1024
 

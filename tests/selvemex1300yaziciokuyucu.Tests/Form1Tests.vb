@@ -113,6 +113,18 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ASpoolFileThatCannotBeReadIsToldAndTheCardReaderReopens()
+        Dim form As Form1 = Start()
+        form.txtyazdiryol.Text = spool
+        Dim reader = CType(GetType(Form1).GetField("m_cardreader", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), Cydevik.SELVEMEX.CardReader.CardReader)
+        Using held As New FileStream(spool, FileMode.Create, FileAccess.Write, FileShare.None)
+            form.Button1.PerformClick()
+            Assert.True(WaitFor(Function() messages.Count > 0))
+            Assert.True(WaitFor(Function() reader.IsOpened()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ASwipeTypesTheDigitsOfItsTrackThenEnter()
         Dim form As Form1 = Start()
         form.Button1.PerformClick()
@@ -123,7 +135,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub TheSameSwipeWithinThreeSecondsOrAnEmptyTrackNoTypesNothing()
+    Public Sub TheSameSwipeWithinThreeSecondsOrAnEmptyOrNonNumericTrackTypesNothing()
         Dim form As Form1 = Start()
         form.Button1.PerformClick()
         Dim typed As TextBox = FocusedTextBox()
@@ -136,7 +148,14 @@ Public Class Form1Tests
         File.WriteAllLines(swipe, {"", ";3333=44?"})
         Assert.True(WaitFor(Function() Not File.Exists(swipe)))
         WaitFor(Function() False, 1)
-        Assert.Equal("111122" & vbLf, typed.Text)
+        form.Timer1.Enabled = False
+        form.txtokuyucu.Text = "x"
+        File.WriteAllLines(swipe, {"", ";5555=66?"})
+        Assert.True(WaitFor(Function() Not File.Exists(swipe)))
+        form.txtokuyucu.Text = "2"
+        File.WriteAllLines(swipe, {"", ";7777=88?"})
+        Assert.True(WaitFor(Function() typed.Text.EndsWith("88" & vbLf)))
+        Assert.Equal("111122" & vbLf & "777788" & vbLf, typed.Text)
     End Sub
 
     <Fact>
