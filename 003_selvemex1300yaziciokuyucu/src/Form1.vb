@@ -213,8 +213,7 @@ Public Class Form1
     End Sub
     Sub bilgioku()
         If Not (m_cardreader Is Nothing) Then
-            If txtokuyucu.Text.Trim.ToString.Length = 0 Then Exit Sub
-            ' A track number that is not a whole number of 0 or more is not read, as an empty one.
+            ' An empty track number, or one that is not a whole number of 0 or more, is not read.
             Dim trackIndex As UInteger
             If Not UInteger.TryParse(txtokuyucu.Text, trackIndex) Then Exit Sub
             Dim buffer As New System.Text.StringBuilder(1024)
