@@ -152,6 +152,7 @@ Public Class Form1Tests
         form.txtokuyucu.Text = "x"
         File.WriteAllLines(swipe, {"", ";5555=66?"})
         Assert.True(WaitFor(Function() Not File.Exists(swipe)))
+        WaitFor(Function() False, 1)
         form.txtokuyucu.Text = "2"
         File.WriteAllLines(swipe, {"", ";7777=88?"})
         Assert.True(WaitFor(Function() typed.Text.EndsWith("88" & vbLf)))
