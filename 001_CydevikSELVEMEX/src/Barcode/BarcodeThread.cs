@@ -57,10 +57,9 @@ namespace Cydevik.SELVEMEX.Barcode
                     buf = new StringBuilder(1024);
                     // Capacity is passed as the native buffer size, so a decoded string longer
                     // than 1024 characters cannot be returned in one call.
-                    Int32 bufsize = (Int32)buf.Capacity;
                     Int32 readSize = 0;
                     byte type = 0;
-                    res = BBBarcodeGetDecodeDataNType(m_nHandle, buf, ref type, bufsize, ref readSize);
+                    res = BBBarcodeGetDecodeDataNType(m_nHandle, buf, ref type, buf.Capacity, ref readSize);
                     // A failed fetch drops this reading and goes straight back to waiting, without
                     // the 10 ms sleep.
                     if (res != 0)

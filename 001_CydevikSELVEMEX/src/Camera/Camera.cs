@@ -307,21 +307,21 @@ namespace Cydevik.SELVEMEX.Camera
             if (!IsOpened())
                 return BB_CAMERA_CODE_ERR_INVALID_HANDLE;
 
-            return _BBCameraSetContrastCS(m_nCameraHandle, (uint)param.contrast);
+            return _BBCameraSetContrastCS(m_nCameraHandle, param.contrast);
         }
         public uint SetSaturation(ref CameraParameter param)
         {
             if (!IsOpened())
                 return BB_CAMERA_CODE_ERR_INVALID_HANDLE;
 
-            return _BBCameraSetSaturationCS(m_nCameraHandle, (uint)param.saturation);
+            return _BBCameraSetSaturationCS(m_nCameraHandle, param.saturation);
         }
         public uint SetBrightness(ref CameraParameter param)
         {
             if (!IsOpened())
                 return BB_CAMERA_CODE_ERR_INVALID_HANDLE;
 
-            return _BBCameraSetBrightnessCS(m_nCameraHandle, (uint)param.brightness);
+            return _BBCameraSetBrightnessCS(m_nCameraHandle, param.brightness);
         }
         public uint SetEffect(ref CameraParameter param)
         {

@@ -49,7 +49,6 @@ namespace Cydevik.SELVEMEX.CardReader
         public void ThreadProc()
         {
             UInt32 res = 0;
-            string strData;
             // One 1024-character buffer is reused for every read.
             StringBuilder buf = new StringBuilder(1024);
 
@@ -59,10 +58,9 @@ namespace Cydevik.SELVEMEX.CardReader
                 res = _BBCardReaderReadData(m_nHandle,0, buf);
                 if (res == 0)
                 {
-                    strData = buf.ToString();                                        
                     // Argument order is args first, then data, the reverse of the barcode
                     // callback.
-                    m_callbackFunc(m_nArgs,strData);
+                    m_callbackFunc(m_nArgs,buf.ToString());
                 }
                 // Unlike the barcode loop, this sleeps after successful reads too, so each pass
                 // takes at least 10 ms.

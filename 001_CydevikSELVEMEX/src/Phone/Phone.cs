@@ -570,16 +570,9 @@ namespace Cydevik.SELVEMEX.Phone
         /// </summary>
         public uint GetServiceProvider()
         {
-            uint result = 0;
             // Returns 0 before any native call when the instance is closed.
             if (!IsOpened()) return 0;
-            else
-            {
-                result = _BBPhoneGetServiceProvider(m_nPhoneHandle);
-                // A native 0 is passed through as 0, so both branches return result unchanged.
-                if (result == 0) return 0;
-                else return (result);
-            }
+            else return _BBPhoneGetServiceProvider(m_nPhoneHandle);
         }
 
         /// <summary>

@@ -389,7 +389,7 @@ namespace Cydevik.SELVEMEX.Printer
 			// The native call writes through the ref argument; on a non-ERROR_NONE result the
 			// caller's value may or may not have been touched, so it should not be relied on when
 			// false is returned.
-			if( _BBPrinterGetDensity( m_nPrinterHandle ,ref density ) != (uint)ERROR_NONE ) { return false; }
+			if( _BBPrinterGetDensity( m_nPrinterHandle ,ref density ) != ERROR_NONE ) { return false; }
 			return true;
         }
 
@@ -411,7 +411,7 @@ namespace Cydevik.SELVEMEX.Printer
 			if( IsOpened() == false ) { return false; }
 			// The value comes back in the same units that SetLineSpacing takes, where 24
 			// corresponds to 4.23mm and 255 is the maximum, about 45.32mm.
-			if( _BBPrinterGetLineSpacing( m_nPrinterHandle ,ref lineSpacing ) != (uint)ERROR_NONE ) { return false; }
+			if( _BBPrinterGetLineSpacing( m_nPrinterHandle ,ref lineSpacing ) != ERROR_NONE ) { return false; }
 			return true;
         }
 
@@ -433,7 +433,7 @@ namespace Cydevik.SELVEMEX.Printer
 			if( IsOpened() == false ) { return false; }
 			// The density codes map in 10% steps from 60% at code 0, so code 3 is 90%, which is
 			// also DENSITY_DEFAULT.
-			if( _BBPrinterSetDensity( m_nPrinterHandle, density ) != (uint)ERROR_NONE ) { return false; }
+			if( _BBPrinterSetDensity( m_nPrinterHandle, density ) != ERROR_NONE ) { return false; }
 			// Init runs after a successful set and its result is part of the outcome, so a true
 			// return means both the set and the init reported ERROR_NONE.
 			if( _BBPrinterInit( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
@@ -458,7 +458,7 @@ namespace Cydevik.SELVEMEX.Printer
 			if( IsOpened() == false ) { return false; }
 			// Spacing is in device units where 24 gives 4.23mm, so one unit is roughly 0.176mm and
 			// 255 units is about 45mm.
-			if( _BBPrinterSetLineSpacing( m_nPrinterHandle ,lineSpacing ) != (uint)ERROR_NONE ) { return false; }
+			if( _BBPrinterSetLineSpacing( m_nPrinterHandle ,lineSpacing ) != ERROR_NONE ) { return false; }
 			// As with SetDensity, the init that follows must also succeed for this method to
 			// return true.
 			if( _BBPrinterInit( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
@@ -481,7 +481,7 @@ namespace Cydevik.SELVEMEX.Printer
 			// Font registration needs an open handle; it makes no check that fontSubCode is one of
 			// the FONTTYPE constants.
 			if( IsOpened() == false ) { return false; }
-			if( _BBPrinterRegisterFontType( m_nPrinterHandle ,fontSubCode ) != (uint)ERROR_NONE  ) { return false; }
+			if( _BBPrinterRegisterFontType( m_nPrinterHandle ,fontSubCode ) != ERROR_NONE  ) { return false; }
 			return true;
         }
 
@@ -502,7 +502,7 @@ namespace Cydevik.SELVEMEX.Printer
 			if( IsOpened() == false ) { return false; }
 			// codeOfSet and fontSubCode are passed unchecked, so pairing them correctly, such as
 			// FONTSET_HANGUL with a FONTTYPE value, is up to the caller.
-			if( _BBPrinterRegisterFontFromSet( m_nPrinterHandle ,codeOfSet, fontSubCode ) != (uint)ERROR_NONE  ) { return false; }
+			if( _BBPrinterRegisterFontFromSet( m_nPrinterHandle ,codeOfSet, fontSubCode ) != ERROR_NONE  ) { return false; }
 			return true;
         }
 
@@ -814,7 +814,7 @@ namespace Cydevik.SELVEMEX.Printer
 			// The handle is cleared only when the native close reports ERROR_NONE; on failure it
 			// stays set, so IsOpened stays true and a later Close or the finalizer will try again
 			// with the same handle.
-			if( _BBPrinterClose( m_nPrinterHandle ) != (int)ERROR_NONE ) { return false; }
+			if( _BBPrinterClose( m_nPrinterHandle ) != ERROR_NONE ) { return false; }
 			// Zeroing the handle is what marks the object closed for every other method, and it
 			// lets a later Open obtain a fresh handle.
 			m_nPrinterHandle = 0;
