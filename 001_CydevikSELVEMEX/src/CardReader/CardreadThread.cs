@@ -11,12 +11,8 @@ namespace Cydevik.SELVEMEX.CardReader
     /// </summary>
     public class CardreadThread
     {
-        /// <summary>
-        /// The managed name differs from the entry point actually bound, which is
-        /// BBCardReaderReadString.
-        /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBCardReaderReadString")]
-        static extern UInt32 _BBCardReaderReadData(UInt32 cardreaderHandle,
+        static extern UInt32 _BBCardReaderReadString(UInt32 cardreaderHandle,
                                                             UInt32 track,
                                                             StringBuilder data);
 
@@ -55,7 +51,7 @@ namespace Cydevik.SELVEMEX.CardReader
             while (m_bThisState)
             {
                 // Reads track 0 only.
-                res = _BBCardReaderReadData(m_nHandle,0, buf);
+                res = _BBCardReaderReadString(m_nHandle,0, buf);
                 if (res == 0)
                 {
                     // Argument order is args first, then data, the reverse of the barcode

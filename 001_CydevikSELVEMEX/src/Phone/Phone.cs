@@ -608,10 +608,10 @@ namespace Cydevik.SELVEMEX.Phone
             else return true;
         }
 
-        public bool GetCdmaPrgmPath(StringBuilder lpMutexName, uint nSize)
+        public bool GetCdmaPrgmPath(StringBuilder lpPrgmPath, uint nSize)
         {
             if (!IsOpened()) return false;
-            else if (!_BBGetCdmaPrgmPath(lpMutexName, nSize)) return false;
+            else if (!_BBGetCdmaPrgmPath(lpPrgmPath, nSize)) return false;
             else return true;
         }
 
@@ -892,7 +892,7 @@ namespace Cydevik.SELVEMEX.Phone
         private static extern bool _BBGetCdmaPrgmMutex(StringBuilder lpMutexName, uint nSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBGetCdmaPrgmPath")]
-        private static extern bool _BBGetCdmaPrgmPath(StringBuilder lpMutexName, uint nSize);
+        private static extern bool _BBGetCdmaPrgmPath(StringBuilder lpPrgmPath, uint nSize);
 
         [DllImport("bbappapi.dll", EntryPoint = "BBSetCdmaPrgmPath")]
         private static extern bool _BBSetCdmaPrgmPath(string lpPrgmPath);
@@ -901,7 +901,7 @@ namespace Cydevik.SELVEMEX.Phone
         /// The second parameter is nSize, passed with the name string.
         /// </summary>
         [DllImport("bbappapi.dll", EntryPoint = "BBSetCdmaPrgmMutex")]
-        private static extern bool _BBSetCdmaPrgmMutex(string lpPrgmPath, uint nSize);
+        private static extern bool _BBSetCdmaPrgmMutex(string lpMutexName, uint nSize);
     }
 
 }
