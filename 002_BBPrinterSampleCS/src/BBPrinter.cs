@@ -56,7 +56,6 @@ namespace BBPrinterSampleCS
 
         private void btTextPrint_Click(object sender, System.EventArgs e)
         {
-            uint Result;
             // The wait below runs even when PrintText fails, so a failed print still polls the
             // printer once.
             if (BBPrint.PrintText("CYDEVIK PRINTER\nTEST", 27) == true)
@@ -67,7 +66,7 @@ namespace BBPrinterSampleCS
                 lbState.Text = "[ Print Text Fail! ]";         
             // WaitUntilPrintEnd returning 3 is treated as still printing; any other code ends the
             // wait, so this loop blocks the UI thread in one-second steps until then.
-            while ((Result = BBPrint.WaitUntilPrintEnd()) == 3) // Wait Until Print Will Be Completed
+            while (BBPrint.WaitUntilPrintEnd() == 3) // Wait Until Print Will Be Completed
             {     
                 System.Threading.Thread.Sleep(1000);
             }
@@ -75,14 +74,13 @@ namespace BBPrinterSampleCS
 
         private void btPrintBarcode_Click(object sender, System.EventArgs e)
         {
-            uint Result;
-            if (BBPrint.PrintBarcode("0123456789", 75, 3, 73, 2) == true)
+            if (BBPrint.PrintBarcode("0123456789", 75, Printer.BARCODE_WIDTH_NORMAL, Printer.BARCODE_CODE128, Printer.BARCODE_ALIGN_CENTER) == true)
             {
                 lbState.Text = "[ Print Barcode ]";
             }
             else
                 lbState.Text = "[ Print Barcode Fail! ]";
-            while ((Result = BBPrint.WaitUntilPrintEnd()) == 3) // Wait Until Print Will Be Completed
+            while (BBPrint.WaitUntilPrintEnd() == 3) // Wait Until Print Will Be Completed
             {
                 System.Threading.Thread.Sleep(1000);
             }
@@ -90,12 +88,11 @@ namespace BBPrinterSampleCS
 
         private void btPrintBMP_Click(object sender, System.EventArgs e)
         {
-            uint Result;
             if (BBPrint.PrintBitmap("\\PrinterReceipt_logobw.bmp", 24) == true)
                 lbState.Text = "[ Print Bitmap ]";
             else
                 lbState.Text = "[ Print Bitmap Fail! ]";
-            while ((Result = BBPrint.WaitUntilPrintEnd()) == 3) // Wait Until Print Will Be Completed
+            while (BBPrint.WaitUntilPrintEnd() == 3) // Wait Until Print Will Be Completed
             {             
                 System.Threading.Thread.Sleep(1000);
             }
@@ -105,7 +102,7 @@ namespace BBPrinterSampleCS
         {
             // Here 0 is the only result taken as success; any other return code from FeedUntilMark
             // counts as a failure.
-            if (0 == BBPrint.FeedUntilMark()) //Feed Until the black rectangle detected on page
+            if (Printer.SUCCESS == BBPrint.FeedUntilMark()) //Feed Until the black rectangle detected on page
             {
                 lbState.Text = "[ Print Until Mark ]";
             }
@@ -120,11 +117,11 @@ namespace BBPrinterSampleCS
             uint nDensity;
             //Set Density With Percentage
             if (cbDensity.SelectedIndex == 0)
-                BBPrint.SetDensity(0);
+                BBPrint.SetDensity(Printer.DENSITY_MIN);
             else if (cbDensity.SelectedIndex == 1)
-                BBPrint.SetDensity(3);
+                BBPrint.SetDensity(Printer.DENSITY_DEFAULT);
             else if (cbDensity.SelectedIndex == 2)
-                BBPrint.SetDensity(8);
+                BBPrint.SetDensity(Printer.DENSITY_MAX);
 
             // Init runs after SetDensity so the new density applies, and GetDensity below reads
             // back the value the printer now holds.
@@ -135,11 +132,11 @@ namespace BBPrinterSampleCS
             BBPrint.GetDensity(ref nDensity);
             // The label changes only when the read-back value is 0, 3 or 8; any other value leaves
             // the previous state text on screen.
-            if (nDensity == 0)
+            if (nDensity == Printer.DENSITY_MIN)
                 lbState.Text = "[ DENSITY MIN ]";
-            else if (nDensity == 3)
+            else if (nDensity == Printer.DENSITY_DEFAULT)
                 lbState.Text = "[ DENSITY DEFAULT ]";
-            else if (nDensity == 8)
+            else if (nDensity == Printer.DENSITY_MAX)
                 lbState.Text = "[ DENSITY MAX ]";
             this.Update();
         }
@@ -151,9 +148,9 @@ namespace BBPrinterSampleCS
             if (cbSpacing.SelectedIndex == 0)
                 BBPrint.SetLineSpacing(24);
             else if (cbSpacing.SelectedIndex == 1)
-                BBPrint.SetLineSpacing(24);
+                BBPrint.SetLineSpacing(Printer.LINESPACING_DEFAULT);
             else if (cbSpacing.SelectedIndex == 2)
-                BBPrint.SetLineSpacing(255);
+                BBPrint.SetLineSpacing(Printer.LINESPACING_MAX);
 
             // Init runs after SetLineSpacing so the setting applies before GetLineSpacing reads it
             // back.
@@ -163,9 +160,9 @@ namespace BBPrinterSampleCS
             BBPrint.GetLineSpacing(ref nLineSpacing);
             if (nLineSpacing == 24)
                 lbState.Text = "[ LINESPACING MIN ]";
-            else if (nLineSpacing == 24)
+            else if (nLineSpacing == Printer.LINESPACING_DEFAULT)
                 lbState.Text = "[ LINESPACING DEFAULT ]";
-            else if (nLineSpacing == 255)
+            else if (nLineSpacing == Printer.LINESPACING_MAX)
                 lbState.Text = "[ LINESPACING MAX ]";
             this.Update();     
         }
@@ -177,17 +174,17 @@ namespace BBPrinterSampleCS
             {
                 // The label shows the font type name for the chosen index: 0 is TYPE_42, 1 is
                 // TYPE_40 and 2 is TYPE_32, matching the combo box items.
-                BBPrint.RegisterFontType(0);
+                BBPrint.RegisterFontType(Printer.FONTTYPE_42);
                 lbState.Text = "[ FONT TYPE 42 ]";
             }
             else if (cbPonttype.SelectedIndex == 1)
             {
-                BBPrint.RegisterFontType(1);
+                BBPrint.RegisterFontType(Printer.FONTTYPE_40);
                 lbState.Text = "[ FONT TYPE 40 ]";
             }
             else if (cbPonttype.SelectedIndex == 2)
             {
-                BBPrint.RegisterFontType(2);
+                BBPrint.RegisterFontType(Printer.FONTTYPE_32);
                 lbState.Text = "[ FONT TYPE 32 ]";
             }
             // Init runs after the font is registered, so the new font takes effect from the next
@@ -203,17 +200,17 @@ namespace BBPrinterSampleCS
             {
                 // The first argument stays 0, so only the second argument, taken from the selected
                 // index, picks the font in this set.
-                BBPrint.RegisterFontFromSet(0, 0);
+                BBPrint.RegisterFontFromSet(Printer.FONTSET_ASCII, Printer.FONTTYPE_42);
                 lbState.Text = "[ FONT TYPE 42 ]";
             }
             else if (cbPontTypeEx.SelectedIndex == 1)
             {
-                BBPrint.RegisterFontFromSet(0, 1);
+                BBPrint.RegisterFontFromSet(Printer.FONTSET_ASCII, Printer.FONTTYPE_40);
                 lbState.Text = "[ FONT TYPE 40 ]";
             }
             else if (cbPontTypeEx.SelectedIndex == 2)
             {
-                BBPrint.RegisterFontFromSet(0, 2);
+                BBPrint.RegisterFontFromSet(Printer.FONTSET_ASCII, Printer.FONTTYPE_32);
                 lbState.Text = "[ FONT TYPE 32 ]";
             }
             BBPrint.Init();
@@ -222,7 +219,6 @@ namespace BBPrinterSampleCS
 
         private void btDCPrint_Click(object sender, System.EventArgs e) //To Printer Memory DC
         {
-            uint Result;
             FONTINFO Font = new FONTINFO();
 
             Font.lfHeight = 20;
@@ -258,7 +254,7 @@ namespace BBPrinterSampleCS
             // the same 3-means-busy rule as the other print buttons.
             BBPrint.PrintDC();
             BBPrint.DeleteDC();
-            while ((Result = BBPrint.WaitUntilPrintEnd()) == 3)
+            while (BBPrint.WaitUntilPrintEnd() == 3)
             {
                 System.Threading.Thread.Sleep(1000);
             }
