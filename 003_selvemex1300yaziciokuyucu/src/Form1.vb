@@ -25,13 +25,13 @@ Public Class Form1
 
     Public Sub AyarlariniOku()
         If System.IO.File.Exists("\ayar.dll") = True Then
-            Dim strWrite As System.IO.StreamReader = System.IO.File.OpenText("\ayar.dll")
-            txtyazdiryol.Text = Trim(strWrite.ReadLine)
-            txtokuyucu.Text = Trim(strWrite.ReadLine)
+            Dim strRead As System.IO.StreamReader = System.IO.File.OpenText("\ayar.dll")
+            txtyazdiryol.Text = Trim(strRead.ReadLine)
+            txtokuyucu.Text = Trim(strRead.ReadLine)
             ' A missing line gives Nothing, which Trim turns into "", so the box stays unchecked.
-            chkbasla.Checked = IIf(Trim(strWrite.ReadLine) = "1", True, False)
-            chkgizle.Checked = IIf(Trim(strWrite.ReadLine) = "1", True, False)
-            strWrite.Close()
+            chkbasla.Checked = IIf(Trim(strRead.ReadLine) = "1", True, False)
+            chkgizle.Checked = IIf(Trim(strRead.ReadLine) = "1", True, False)
+            strRead.Close()
         End If
     End Sub
 
@@ -151,9 +151,7 @@ Public Class Form1
     Sub yaz(ByVal data As String)
         Dim say As Integer
         Dim sayi As String
-        Dim aranan As String
         sayi = "0123456789"
-        aranan = data
         ' Only the characters 0-9 are sent, then Enter. Example: ";1234=56?" types 123456 and
         ' Enter.
         For say = 0 To data.Length - 1
@@ -161,7 +159,7 @@ Public Class Form1
                 OpenNETCF.Windows.Forms.SendKeys.Send(data(say))
             End If
         Next
-        OpenNETCF.Windows.Forms.SendKeys.Send(System.Convert.ToChar(13))
+        OpenNETCF.Windows.Forms.SendKeys.Send(ControlChars.Cr)
     End Sub
 
 
